@@ -1,0 +1,4 @@
+Partial Public Class MasterPageLogin
+    Inherits System.Web.UI.MasterPage
+
+End Class
