@@ -148,4 +148,11 @@ public partial class TurnoDataGrelha : System.Web.UI.Page
             ChkDiaFim31.ForeColor = lngCor == 255 ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
     }
+
+    /// <summary>Each end-day check box posts back when ticked or unticked: red when ticked, black when not.</summary>
+    protected void ChkDiaFim_CheckedChanged(object sender, System.EventArgs e)
+    {
+        CheckBox box = (CheckBox)sender;
+        ChkDiaFimCor(box.Text, box.Checked ? 255 : 0);
+    }
 }

@@ -85,4 +85,10 @@ public partial class TurnoDataGrelha : System.Web.UI.Page {
         else if (Strings.InStr(ChkDiaIni31.Text, strDia, CompareMethod.Binary) != 0) ChkDiaIni31.ForeColor = lngCor == 255 ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         
     }
+
+    /// <summary>Each start-day check box posts back when ticked or unticked: red when ticked, black when not.</summary>
+    protected void ChkDiaIni_CheckedChanged(object sender, System.EventArgs e) {
+        CheckBox box = (CheckBox)sender;
+        ChkDiaIniCor(box.Text, box.Checked ? 255 : 0);
+    }
 }

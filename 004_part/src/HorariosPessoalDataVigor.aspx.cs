@@ -152,4 +152,11 @@ public partial class HorariosPessoalDataVigor : System.Web.UI.Page, System.Web.S
             ChkDiaIni31.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
         }
     }
+
+    /// <summary>Each start-day check box posts back when ticked or unticked: red when ticked, black when not.</summary>
+    protected void ChkDiaIni_CheckedChanged(object sender, System.EventArgs e)
+    {
+        CheckBox box = (CheckBox)sender;
+        ChkDiaIniCor(box.Text, box.Checked ? 255 : 0);
+    }
 }
