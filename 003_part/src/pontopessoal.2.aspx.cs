@@ -1160,4 +1160,105 @@ public partial class pontopessoal : System.Web.UI.Page, System.Web.SessionState.
 				this.CarregaGrelha(-1, DateTime.MinValue, DateTime.MinValue, false, false);
 		}
 	}
+
+	// Erros da importação de picagens
+	void CarregaGrelhaErrosProcessamento()
+	{
+		grdErrosProcessamento.DataSource = LigacaoFastOLEDB.FastExecReader("Select * From ErrosImportacaoExportacao Order By ErrosImportacaoExportacao.NumeroRegisto");
+		grdErrosProcessamento.DataBind();
+	}
+
+	// Escolhe o valor de cboDiasPonto e volta a carregar a grelha
+	void cboDiasPontoActualizar(int intDiasPonto)
+	{
+		cboDiasPonto.SelectedValue = intDiasPonto.ToString();
+		CarregaGrelha(0, DateTime.Now, DateTime.MinValue, true, false);
+	}
+
+	// O filtro com os campos de Pessoal na tabela strTabela: pelo número de empregado onde a tabela não tem o campo.
+	// strFiltro já traz os valores escritos (strValores); strFiltroAuxiliar, se houver, junta-se ao filtro.
+	string AlterarFiltroPessoal(string strFiltro, string[,] strValores, string strFiltroAuxiliar, string strTabela)
+	{
+		string strResultado = "";
+		string strCondicao = "";
+		string[] strPartes = System.Text.RegularExpressions.Regex.Split((strFiltro ?? "") + (string.IsNullOrEmpty(strFiltroAuxiliar) ? "" : " And " + strFiltroAuxiliar), " And ", System.Text.RegularExpressions.RegexOptions.IgnoreCase);
+		for (int intC = 0; intC < strPartes.Length; intC++)
+		{
+			strCondicao = strCondicao + (strCondicao == "" ? "" : " And ") + strPartes[intC];
+			// "Between x And y" continua na parte seguinte
+			if (Strings.InStr(strCondicao, " Between ", CompareMethod.Text) != 0 && System.Text.RegularExpressions.Regex.Matches(strCondicao, " And ", System.Text.RegularExpressions.RegexOptions.IgnoreCase).Count == 0 && intC + 1 < strPartes.Length)
+				continue;
+			if (strCondicao.Trim() != "")
+			{
+				if (Strings.InStr(strCondicao, "Pessoal.NumeroEmpregado ") != 0)
+					strCondicao = strCondicao.Replace("Pessoal.NumeroEmpregado ", strTabela + ".NumeroEmpregado ");
+				else if (Strings.InStr(strCondicao, "Pessoal.") != 0)
+					strCondicao = " " + strTabela + ".NumeroEmpregado In (Select Pessoal.NumeroEmpregado From Pessoal Where" + strCondicao + ") ";
+				strResultado = strResultado + (strResultado == "" ? "" : " And ") + strCondicao;
+			}
+			strCondicao = "";
+		}
+		return strResultado;
+	}
+
+	// Opção 3 de cboDiasPonto: as linhas de strSql por oficina e horário
+	string ExportarPontoOficinaHorarioExcel(string strSql)
+	{
+		int intOrdem = strSql.LastIndexOf(" Order By ", StringComparison.OrdinalIgnoreCase);
+		return "Select * From (" + (intOrdem >= 0 ? strSql.Substring(0, intOrdem) : strSql) + ") As qryPontoOficinaHorario Order By " + (blnOcultarOficina ? "" : "[Oficina/Secção], ") + (blnOcultarHorario ? "" : "[Horário], ") + "[Núm], Data";
+	}
+
+	static string FormatarMinutos(string strMinutos)
+	{
+		return "right('\u00A0' + ltrim(str(" + strMinutos + "/60)),4) + ':' + right('0' + ltrim(str(Abs(" + strMinutos + ")%60)),2)";
+	}
+
+	// Vista com extras e faltas: a lista de campos da grelha e, nas referências, as das exportações, dos totais e do saldo anterior.
+	// Todas acabam em NumeroEmpregado2, Data2, Tipo, com as mesmas colunas, para as uniões e a ordenação de CarregaGrelha.
+	string lercamposSql(string strFiltroPessoal, ref string strCamposSelect, ref string strCamposGrelha, ref string strCamposGrelhaExportar, ref string strcamposgrelhatotais, ref string strCamposSelectAux, bool blnACL, long lngNumeroEmpregado, ref string strFiltroRelogios, ref string strCamposHeaderExportar, ref string strSaldoAnterior)
+	{
+		string strPontos = "", strPontosExportar = "", strPontosTotais = "", strPontosSaldo = "", strCabecalho = "", strCabecalhoSubsidios = "", strSubsidios = "", strSubsidiosNulos = "";
+		for (int intC = 1; intC <= maxPontosDia; intC++)
+		{
+			string strNome = "[" + (intC % 2 == 0 ? "Saída" : "Entrada") + ((intC + 1) / 2) + "]";
+			strPontos = strPontos + ", qryPontoRefCruzada.[" + intC + "] As [" + intC.ToString("00") + "]";
+			strPontosExportar = strPontosExportar + ", qryPontoRefCruzada.[" + intC + "] As " + strNome;
+			strPontosTotais = strPontosTotais + ", " + (intC == maxPontosDia ? "'Totais'" : "Null") + " As [" + intC.ToString("00") + "]";
+			strPontosSaldo = strPontosSaldo + ", " + (intC == 1 ? "'Saldo anterior'" : "Null") + " As [" + intC.ToString("00") + "]";
+			strCabecalho = strCabecalho + "; " + strNome;
+		}
+		foreach (string strSubsidio in LordaVex.FuncoesWeb.ColunasSubsidios())
+		{
+			strSubsidios = strSubsidios + ", QryPontoRefCruzadaSubsidios." + strSubsidio + " As " + strSubsidio;
+			strSubsidiosNulos = strSubsidiosNulos + ", Null As " + strSubsidio;
+			strCabecalhoSubsidios = strCabecalhoSubsidios + "; " + strSubsidio;
+		}
+
+		string strInicio = "qryPontoRefCruzada.NumeroEmpregado As [Núm], Null As Nome, Cast(qryPontoRefCruzada.Data As Date) As Data, " + TabelaDPE + ".DiadeSemana";
+		string strFim = ", right('0' + ltrim(str(Datepart(Hour, qryPontoRefCruzada.Horas))),2) + ':' + right('0' + ltrim(str(Datepart(Minute, qryPontoRefCruzada.Horas))),2) As Total";
+		strFim = strFim + ", Case When qryPontoRefCruzada.Sinal=-1 Then '-' Else '\u00A0' End + right('0' + ltrim(str(Datepart(Hour, qryPontoRefCruzada.Saldo))),2) + ':' + right('0' + ltrim(str(Datepart(Minute, qryPontoRefCruzada.Saldo))),2) As Saldo";
+		strFim = strFim + ", qryPontoRefCruzadaExtras.MinutosE As Extras, qryPontoRefCruzadaFaltas.MinutosF As Faltas";
+		string strChave = ", qryPontoRefCruzada.NumeroEmpregado As NumeroEmpregado2, qryPontoRefCruzada.Data As Data2, 1 As Tipo";
+
+		strCamposSelect = strInicio + strPontosExportar + strFim + strSubsidios.Replace("QryPontoRefCruzadaSubsidios.", "qryPontoRefCruzadaSubsidios.") + strChave;
+		strCamposGrelha = strCamposSelect;
+		strCamposGrelhaExportar = "[Núm]; Nome; Data; DiadeSemana" + strCabecalho + "; Total; Saldo; Extras; Faltas" + strCabecalhoSubsidios;
+		strCamposHeaderExportar = strCamposGrelhaExportar;
+
+		strcamposgrelhatotais = "Null As [Núm], Null As Nome, Null As Data, Null As DiadeSemana" + strPontosTotais;
+		strcamposgrelhatotais = strcamposgrelhatotais + ", " + FormatarMinutos("Sum(qryTotaisRefCruzada.MinutosDia)") + " As Total";
+		strcamposgrelhatotais = strcamposgrelhatotais + ", " + FormatarMinutos("Cast(Sum(Cast(qryTotaisRefCruzada.MinutosSaldoDia As Real)*qryTotaisRefCruzada.Sinal) As Int)") + " As Saldo";
+		strcamposgrelhatotais = strcamposgrelhatotais + ", Null As Extras, Null As Faltas" + strSubsidiosNulos + ", qryTotaisRefCruzada.NumeroEmpregado As NumeroEmpregado2, GetDate() As Data2, 2 As Tipo";
+		strCamposSelectAux = strcamposgrelhatotais;
+
+		strSaldoAnterior = "qrySaldoAnterior.NumeroEmpregado As [Núm], Null As Nome, qrySaldoAnterior.Data As Data, Null As DiadeSemana" + strPontosSaldo + ", Null As Total";
+		strSaldoAnterior = strSaldoAnterior + ", " + FormatarMinutos("qrySaldoAnterior.MinutosDia*qrySaldoAnterior.Sinal") + " As Saldo";
+		strSaldoAnterior = strSaldoAnterior + ", Null As Extras, Null As Faltas" + strSubsidiosNulos + ", qrySaldoAnterior.NumeroEmpregado As NumeroEmpregado2, qrySaldoAnterior.Data As Data2, 0 As Tipo";
+
+		// o filtro dos relógios passa a ser sobre as picagens de cada linha da grelha
+		if (strFiltroRelogios != "")
+			strFiltroRelogios = " Exists (Select Ponto.NumeroEmpregado From Ponto Where Ponto.NumeroEmpregado=qryPontoRefCruzada.NumeroEmpregado And Ponto.Data=qryPontoRefCruzada.Data And " + strFiltroRelogios + ") ";
+
+		return strInicio + strPontos + strFim + strSubsidios + strChave;
+	}
 }

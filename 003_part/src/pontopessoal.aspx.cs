@@ -5,12 +5,6 @@ using System.Web.UI.WebControls;
 using System.Data.SqlClient;
 using System.Net.Mail;
 using System.Web.Configuration;
-using Uol.PagSeguro.Constants;
-using Uol.PagSeguro.Domain;
-using Uol.PagSeguro.Exception;
-using Uol.PagSeguro.Resources;
-using Uol.PagSeguro.Service;
-using Uol.PagSeguro.Helpers;
 using System.Web.Services;
 
 public partial class pontopessoal : System.Web.UI.Page
@@ -503,4 +497,162 @@ public partial class pontopessoal : System.Web.UI.Page
     }
 
     protected virtual TextBox txtDataProcDia9 { get; set; }
+
+    // Fields that CarregaGrelha shares with the page's other methods
+    string strSqlFiltroPublic = "";
+    string strFiltroPessoalCentrosCusto = "";
+    string strQryPontoRefCruzadaFaltas = "";
+    string strQryPontoRefCruzadaExtras = "";
+    string strQryPontoRefCruzadaSubsidios = "";
+    int maxPontosDia;
+    int NumColunas;
+    int intOcultarExtrasFaltasWeb;
+
+    // Days processed per employee, and the column of its day, that the grid's SQL joins
+    const string TabelaDPE = "DiasProcEmpregado";
+    const string TabelaDPEData = "Inicio";
+    // The pivot's last punch column
+    const int IndexFaltasExtrasConfirmacaoFalta = 20;
+    // Object type of the time clocks (Objectos.TipoObjecto), and this page's option number
+    const int OBJ_RELOGIOS = 1;
+    const int intEsta_Opcao = 21;
+
+    LordaVex.Login login = new LordaVex.Login();
+    LordaVex.Permissoes permissoes = new LordaVex.Permissoes();
+
+    // Columns that the grid hides: the web.config setting of the same name without "bln"
+    bool blnOcultarLocalizacao, blnOcultarLocalizacaoDescricao, blnOcultarNotas, blnOcultarHorario, blnOcultarOficina, blnOcultarCentroCusto, blnOcultarSaldo, blnOcultarAcumuladoBH;
+
+    static bool LerOpcao(string chave)
+    {
+        bool valor;
+        return bool.TryParse(LordaVex.FuncoesWeb.LerWebConfig(chave), out valor) && valor;
+    }
+
+    protected void Page_Load(object sender, System.EventArgs e)
+    {
+        blnOcultarLocalizacao = LerOpcao("OcultarLocalizacao");
+        blnOcultarLocalizacaoDescricao = LerOpcao("OcultarLocalizacaoDescricao");
+        blnOcultarNotas = LerOpcao("OcultarNotas");
+        blnOcultarHorario = LerOpcao("OcultarHorario");
+        blnOcultarOficina = LerOpcao("OcultarOficina");
+        blnOcultarCentroCusto = LerOpcao("OcultarCentroCusto");
+        blnOcultarSaldo = LerOpcao("OcultarSaldo");
+        blnOcultarAcumuladoBH = LerOpcao("OcultarAcumuladoBH");
+
+        // the signed-in employee's cost centres, as an SQL list ('A','B')
+        string strCentrosCusto = "";
+        foreach (System.Data.DataRow linha in LordaVex.DAL.OLEDB.LigacaoFastOLEDB.FastExecReader("Select PessoalCentrosCusto.CentroCusto From PessoalCentrosCusto Where PessoalCentrosCusto.NumeroEmpregado=?", login.NumeroEmpregado).Rows)
+            strCentrosCusto = strCentrosCusto + (strCentrosCusto == "" ? "(" : ",") + "'" + System.Convert.ToString(linha[0]).Replace("'", "''") + "'";
+        lblPessoalCentrosCusto.Text = strCentrosCusto == "" ? "" : strCentrosCusto + ")";
+
+        CarregaGrelha(0, System.DateTime.Now, System.DateTime.MinValue, IsPostBack, !IsPostBack);
+    }
+
+    // Punch rows: each edits one punch of the signed-in employee; dates yyyy-MM-dd, times HH:mm
+    void MostrarErro(string strMensagem)
+    {
+        lblMsg.ForeColor = System.Drawing.Color.Red;
+        lblMsg.Text = "Erro: " + strMensagem;
+        lblMsg.Visible = true;
+    }
+
+    static bool LerData(string strTexto, string strFormato, out System.DateTime dtData)
+    {
+        return System.DateTime.TryParseExact(strTexto.Trim(), strFormato, System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, out dtData);
+    }
+
+    void DiaMudar(TextBox txtDataProc, int intDias)
+    {
+        System.DateTime dtDia;
+        if (LerData(txtDataProc.Text, "yyyy-MM-dd", out dtDia))
+            txtDataProc.Text = dtDia.AddDays(intDias).ToString("yyyy-MM-dd");
+    }
+
+    void AlterarRegisto(TextBox txtData, TextBox txtHora, Label lblOriginal)
+    {
+        lblOriginal.Text = txtData.Text.Trim() + " " + txtHora.Text.Trim();
+    }
+
+    void Gravar(TextBox txtDataProc, TextBox txtData, TextBox txtHora, Label lblOriginal)
+    {
+        System.DateTime dtDataHora, dtDia, dtOriginal;
+        if (!LerData(txtData.Text + " " + txtHora.Text, "yyyy-MM-dd HH:mm", out dtDataHora))
+        {
+            MostrarErro("data ou hora inválida.");
+            return;
+        }
+        if (!LerData(txtDataProc.Text, "yyyy-MM-dd", out dtDia))
+            dtDia = dtDataHora.Date;
+
+        if (LerData(lblOriginal.Text, "yyyy-MM-dd HH:mm", out dtOriginal))
+            LordaVex.DAL.OLEDB.LigacaoFastOLEDB.FastExecNonQuery("Update Ponto Set Ponto.Data=?, Ponto.DataHora=?, Ponto.DataHoraHorario=?, Ponto.Manual=-6 Where Ponto.NumeroEmpregado=? And Ponto.DataHoraHorario=? And Ponto.Anulado=0",
+                dtDia, dtDataHora, dtDataHora, login.NumeroEmpregado, dtOriginal);
+        else
+            LordaVex.DAL.OLEDB.LigacaoFastOLEDB.FastExecNonQuery("Insert Into Ponto (NumeroEmpregado, Data, DataHora, DataHoraHorario, Manual, Anulado, OrdemEntradaDia) Select ?, ?, ?, ?, -1, 0, Count(*)+1 From Ponto Where Ponto.NumeroEmpregado=? And Ponto.Data=?",
+                login.NumeroEmpregado, dtDia, dtDataHora, dtDataHora, login.NumeroEmpregado, dtDia);
+
+        lblOriginal.Text = "";
+        CarregaGrelha(login.NumeroEmpregado, dtDia, System.DateTime.MinValue, true, false);
+    }
+
+    void Eliminar(TextBox txtDataProc, TextBox txtData, TextBox txtHora, Label lblOriginal)
+    {
+        System.DateTime dtDataHora, dtDia;
+        if (!LerData(lblOriginal.Text != "" ? lblOriginal.Text : txtData.Text + " " + txtHora.Text, "yyyy-MM-dd HH:mm", out dtDataHora))
+        {
+            MostrarErro("data ou hora inválida.");
+            return;
+        }
+        if (!LerData(txtDataProc.Text, "yyyy-MM-dd", out dtDia))
+            dtDia = dtDataHora.Date;
+
+        LordaVex.DAL.OLEDB.LigacaoFastOLEDB.FastExecNonQuery("Update Ponto Set Ponto.Anulado=-1 Where Ponto.NumeroEmpregado=? And Ponto.DataHoraHorario=?", login.NumeroEmpregado, dtDataHora);
+
+        txtData.Text = "";
+        txtHora.Text = "";
+        lblOriginal.Text = "";
+        CarregaGrelha(login.NumeroEmpregado, dtDia, System.DateTime.MinValue, true, false);
+    }
+
+    void AnularAlteracao(TextBox txtData, TextBox txtHora, Label lblOriginal)
+    {
+        if (lblOriginal.Text == "")
+            return;
+        txtData.Text = lblOriginal.Text.Split(' ')[0];
+        txtHora.Text = lblOriginal.Text.Split(' ')[1];
+        lblOriginal.Text = "";
+    }
+
+    protected void btnAnularAlteracaoDia4_Click(object sender, ImageClickEventArgs e) { AnularAlteracao(txtDataDia4, txtHoraDia4, lblDataHoraDiaOriginal4); }
+
+    protected void btnDiaMenosDia5_Click(object sender, ImageClickEventArgs e) { DiaMudar(txtDataProcDia5, -1); }
+    protected void btnDiaMaisDia5_Click(object sender, ImageClickEventArgs e) { DiaMudar(txtDataProcDia5, 1); }
+    protected void btnAlterarRegistoDia5_Click(object sender, ImageClickEventArgs e) { AlterarRegisto(txtDataDia5, txtHoraDia5, lblDataHoraDiaOriginal5); }
+    protected void btnGravarDia5_Click(object sender, ImageClickEventArgs e) { Gravar(txtDataProcDia5, txtDataDia5, txtHoraDia5, lblDataHoraDiaOriginal5); }
+    protected void btnEmiminarDia5_Click(object sender, ImageClickEventArgs e) { Eliminar(txtDataProcDia5, txtDataDia5, txtHoraDia5, lblDataHoraDiaOriginal5); }
+    protected void btnAnularAlteracaoDia5_Click(object sender, ImageClickEventArgs e) { AnularAlteracao(txtDataDia5, txtHoraDia5, lblDataHoraDiaOriginal5); }
+
+    protected void btnDiaMenosDia6_Click(object sender, ImageClickEventArgs e) { DiaMudar(txtDataProcDia6, -1); }
+    protected void btnDiaMaisDia6_Click(object sender, ImageClickEventArgs e) { DiaMudar(txtDataProcDia6, 1); }
+    protected void btnAlterarRegistoDia6_Click(object sender, ImageClickEventArgs e) { AlterarRegisto(txtDataDia6, txtHoraDia6, lblDataHoraDiaOriginal6); }
+    protected void btnGravarDia6_Click(object sender, ImageClickEventArgs e) { Gravar(txtDataProcDia6, txtDataDia6, txtHoraDia6, lblDataHoraDiaOriginal6); }
+    protected void btnEmiminarDia6_Click(object sender, ImageClickEventArgs e) { Eliminar(txtDataProcDia6, txtDataDia6, txtHoraDia6, lblDataHoraDiaOriginal6); }
+    protected void btnAnularAlteracaoDia6_Click(object sender, ImageClickEventArgs e) { AnularAlteracao(txtDataDia6, txtHoraDia6, lblDataHoraDiaOriginal6); }
+
+    protected void btnDiaMenosDia7_Click(object sender, ImageClickEventArgs e) { DiaMudar(txtDataProcDia7, -1); }
+    protected void btnDiaMaisDia7_Click(object sender, ImageClickEventArgs e) { DiaMudar(txtDataProcDia7, 1); }
+    protected void btnAlterarRegistoDia7_Click(object sender, ImageClickEventArgs e) { AlterarRegisto(txtDataDia7, txtHoraDia7, lblDataHoraDiaOriginal7); }
+    protected void btnGravarDia7_Click(object sender, ImageClickEventArgs e) { Gravar(txtDataProcDia7, txtDataDia7, txtHoraDia7, lblDataHoraDiaOriginal7); }
+    protected void btnEmiminarDia7_Click(object sender, ImageClickEventArgs e) { Eliminar(txtDataProcDia7, txtDataDia7, txtHoraDia7, lblDataHoraDiaOriginal7); }
+    protected void btnAnularAlteracaoDia7_Click(object sender, ImageClickEventArgs e) { AnularAlteracao(txtDataDia7, txtHoraDia7, lblDataHoraDiaOriginal7); }
+
+    protected void btnDiaMenosDia8_Click(object sender, ImageClickEventArgs e) { DiaMudar(txtDataProcDia8, -1); }
+    protected void btnDiaMaisDia8_Click(object sender, ImageClickEventArgs e) { DiaMudar(txtDataProcDia8, 1); }
+    protected void btnAlterarRegistoDia8_Click(object sender, ImageClickEventArgs e) { AlterarRegisto(txtDataDia8, txtHoraDia8, lblDataHoraDiaOriginal8); }
+    protected void btnGravarDia8_Click(object sender, ImageClickEventArgs e) { Gravar(txtDataProcDia8, txtDataDia8, txtHoraDia8, lblDataHoraDiaOriginal8); }
+    protected void btnEmiminarDia8_Click(object sender, ImageClickEventArgs e) { Eliminar(txtDataProcDia8, txtDataDia8, txtHoraDia8, lblDataHoraDiaOriginal8); }
+    protected void btnAnularAlteracaoDia8_Click(object sender, ImageClickEventArgs e) { AnularAlteracao(txtDataDia8, txtHoraDia8, lblDataHoraDiaOriginal8); }
+
+    protected void btnDiaMenosDia9_Click(object sender, ImageClickEventArgs e) { DiaMudar(txtDataProcDia9, -1); }
 }
