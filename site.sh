@@ -70,7 +70,7 @@ test)
     serve "$PORT"
     RUNNER="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
     SITE_URL="http://127.0.0.1:$PORT/" SITE_ROOT="$ROOT" mono "$RUNNER" \
-        tests/MasterTests/bin/MasterTests.dll tests/WebTests/bin/WebTests.dll -noshadow -xml obj/tests.xml
+        tests/MasterTests/bin/MasterTests.dll tests/WebTests/bin/WebTests.dll -noshadow -parallel none -xml obj/tests.xml
     stop "$PORT"
     python3 - <<'PY'
 import xml.etree.ElementTree as ET

@@ -9,7 +9,7 @@ public class DayCheckBoxTests
         site.Get("002_part/src/TurnoDataGrelha.aspx");
         site.Post("__EVENTTARGET", "ChkDiaIni11", "ChkDiaIni11", "on");
         Assert.Equal(new[] { "ChkDiaIni11" }, site.Red());
-        site.Post("__EVENTTARGET", "ChkDiaIni11");
+        site.Post("__EVENTTARGET", "ChkDiaIni11", "ChkDiaIni11", null);
         Assert.Empty(site.Red());
         Assert.Contains("<span style=\"color:Black;\"><input id=\"ChkDiaIni11\"", site.Html);
     }
@@ -30,7 +30,7 @@ public class DayCheckBoxTests
         site.Get("004_part/src/HorariosPessoalDataVigor.aspx");
         site.Post("__EVENTTARGET", "ChkDiaIni5", "ChkDiaIni5", "on");
         Assert.Equal(new[] { "ChkDiaIni5" }, site.Red());
-        site.Post("__EVENTTARGET", "ChkDiaIni5");
+        site.Post("__EVENTTARGET", "ChkDiaIni5", "ChkDiaIni5", null);
         Assert.Empty(site.Red());
     }
 }
