@@ -4,7 +4,6 @@
 #   ./site.sh test    builds, starts the site on its own port ($TEST_PORT, 8089 by default), runs all the tests, stops it
 cd "$(dirname "$0")"
 ROOT=$(pwd)
-export MONO_IOMAP=all
 PROJECTS="stubs/SqlServerStandIn/SqlServerStandIn.csproj 001_part/src/App.vbproj Web.csproj"
 TESTS="tests/MasterTests/MasterTests.vbproj tests/WebTests/WebTests.csproj"
 PAGES="stubs/Login.aspx 002_part/src/TurnoDataGrelha.aspx 003_part/src/pontopessoal.aspx 004_part/src/HorariosPessoalDataVigor.aspx"

@@ -38,8 +38,8 @@ public partial class pontopessoal : System.Web.UI.Page
     }
 
     /// <summary>
-    /// This label shows the day's value as it was before editing. Its text is never set here, only
-    /// declared.
+    /// This label shows the day's value as it was before editing. The row's handlers below set its
+    /// text.
     /// </summary>
     protected virtual Label lblDataHoraDiaOriginal4 { get; set; }
 

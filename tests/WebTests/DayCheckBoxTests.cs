@@ -32,5 +32,6 @@ public class DayCheckBoxTests
         Assert.Equal(new[] { "ChkDiaIni5" }, site.Red());
         site.Post("__EVENTTARGET", "ChkDiaIni5", "ChkDiaIni5", null);
         Assert.Empty(site.Red());
+        Assert.Contains("<span style=\"color:Black;\"><input id=\"ChkDiaIni5\"", site.Html);
     }
 }

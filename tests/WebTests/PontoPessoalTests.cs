@@ -54,6 +54,41 @@ public class PontoPessoalTests
         Assert.Matches("<span id=\"lblMsg\" style=\"color:Red;\">Erro: 0", site.Html);
         Assert.DoesNotContain("<td>", site.Html);
     }
+
+    [Fact]
+    public void ASavedFiltersPessoalLine_ReachesTheExtrasViewThroughTheEmployeeNumber()
+    {
+        Site site = new Site();
+        site.Get(Page);
+        string lines = "-- From OpcoesFiltrosLinhas\nLinha;Campo;Operador;Valor\n1;Pessoal.CentroCusto;=;'A'";
+        Site.Answers(string.Join("\n\n", System.Linq.Enumerable.Repeat(lines, 7)), MaxPontos3);
+        int mark = Site.LogMark();
+        site.Post("txtFiltro", "5", "__EVENTTARGET", "ChkVisualizarExtraFaltas", "ChkVisualizarExtraFaltas", "on");
+        Assert.Contains("Where (Ponto.Anulado = 0 Or Ponto.Manual Is Null) And  Ponto.NumeroEmpregado In (Select Pessoal.NumeroEmpregado From Pessoal Where Pessoal.CentroCusto = 'A' )", Site.Log(mark));
+        Assert.Contains("WHERE  qryPontoRefCruzada.NumeroEmpregado In (Select Pessoal.NumeroEmpregado From Pessoal Where Pessoal.CentroCusto = 'A' )", Site.Log(mark));
+    }
+
+    [Fact]
+    public void ByWorkshopAndSchedule_OrdersTheGridQueryByWorkshopThenSchedule()
+    {
+        Site site = new Site();
+        site.Get(Page);
+        Site.Answers(MaxPontos3);
+        int mark = Site.LogMark();
+        site.Post("__EVENTTARGET", "cboDiasPonto", "cboDiasPonto", "3");
+        Assert.Contains("FOR OrdemEntradaDia In ([01],[02],[03],[04]) ) AS p ) As qryPontoOficinaHorario Order By [Oficina/Secção], [Horário], [Núm], Data", Site.Log(mark));
+    }
+
+    [Fact]
+    public void ImportErrors_AreShownInTheirPanel_ToWhoMayReadThem()
+    {
+        Site site = new Site();
+        Site.Answers("-- Select Top 1 ErrosImportacaoExportacao.NumeroRegisto\nNumeroRegisto\n1", "-- From Permissoes\nN\n1",
+            "-- Select * From ErrosImportacaoExportacao\nNumeroRegisto;Descricao\n1;linha errada");
+        site.Get(Page);
+        Assert.Contains("Erros de importação:", site.Html);
+        Assert.Contains("<td>linha errada</td>", site.Html);
+    }
 }
 
 public class PunchRowTests
