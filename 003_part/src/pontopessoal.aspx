@@ -21,7 +21,7 @@
             <asp:CheckBox ID="ChkVisualizarTotais" runat="server" Text="Totais" AutoPostBack="true" />
             <asp:CheckBox ID="ChkVisualizarExtraFaltas" runat="server" Text="Extras e faltas" AutoPostBack="true" />
         </div>
-        <asp:Label ID="lblMsg" runat="server" />
+        <asp:Label ID="lblMsg" runat="server" EnableViewState="false" />
         <asp:GridView ID="grdDados" runat="server" />
         <asp:Panel ID="pnlErrosProcessamento" runat="server" Visible="false">
             Erros de importação:

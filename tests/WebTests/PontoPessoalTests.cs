@@ -27,6 +27,7 @@ public class PontoPessoalTests
         site.Post("btnPesquisar", "Pesquisar");
         Assert.Contains("FOR OrdemEntradaDia In ([01],[02],[03],[04]) )", Site.Log(mark));
         Assert.Matches("<td>Ana Silva</td><td>2026-12-15</td><td>08:00</td><td>12:00</td><td>13:00</td>", site.Html);
+        Assert.DoesNotContain("Não existem picagens registadas.", site.Html);
     }
 
     [Fact]
