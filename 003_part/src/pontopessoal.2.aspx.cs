@@ -504,7 +504,7 @@ public partial class pontopessoal : System.Web.UI.Page, System.Web.SessionState.
 
 				if (strFiltroMaxOrdemEntradaDia != "")
 				{
-					strSqlPonto = "Select * From (" + strSqlPonto + ") As QPonto2 Where " + strFiltroMaxOrdemEntradaDia;
+					strSqlPonto = "Select * From (" + strSqlPonto + ") As QPonto2 Where " + strFiltroMaxOrdemEntradaDia + " Order By  MaxPontos Desc";
 				}
 				else
 					strSqlPonto = strSqlPonto + " Order By  MaxPontos Desc";

@@ -70,6 +70,18 @@ public class PontoPessoalTests
     }
 
     [Fact]
+    public void ASavedFilterOnTheDaysLastPunchNumber_StillTakesTheDayWithMostPunchesFirst()
+    {
+        Site site = new Site();
+        site.Get(Page);
+        string lines = "-- From OpcoesFiltrosLinhas\nLinha;Campo;Operador;Valor\n1;MaxOrdemEntradaDia;>;2";
+        Site.Answers(string.Join("\n\n", System.Linq.Enumerable.Repeat(lines, 7)));
+        int mark = Site.LogMark();
+        site.Post("txtFiltro", "5", "btnPesquisar", "Pesquisar");
+        Assert.Contains(") As QPonto2 Where  MaxOrdemEntradaDia > 2  Order By  MaxPontos Desc", Site.Log(mark));
+    }
+
+    [Fact]
     public void ByWorkshopAndSchedule_OrdersTheGridQueryByWorkshopThenSchedule()
     {
         Site site = new Site();
