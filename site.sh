@@ -4,9 +4,9 @@
 #   ./site.sh test    builds, starts the site on its own port ($TEST_PORT, 8089 by default), runs all the tests, stops it
 cd "$(dirname "$0")"
 ROOT=$(pwd)
-PROJECTS="stubs/SqlServerStandIn/SqlServerStandIn.csproj 001_part/src/App.vbproj Web.csproj"
+PROJECTS="stubs/SqlServerStandIn/SqlServerStandIn.csproj App.vbproj Web.csproj"
 TESTS="tests/MasterTests/MasterTests.vbproj tests/WebTests/WebTests.csproj"
-PAGES="stubs/Login.aspx 002_part/src/TurnoDataGrelha.aspx 003_part/src/pontopessoal.aspx 004_part/src/HorariosPessoalDataVigor.aspx"
+PAGES="stubs/Login.aspx TurnoDataGrelha.aspx pontopessoal.aspx HorariosPessoalDataVigor.aspx"
 
 build() {
     for p in "$@"; do dotnet build "$p" -nologo -v q -clp:ErrorsOnly || exit 1; done

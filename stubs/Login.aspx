@@ -1,11 +1,11 @@
 <%-- Stand-in for the program's sign-in, which is not part of this code: it keeps the employee number typed in Session["NumeroEmpregado"]. --%>
-<%@ Page Language="C#" MasterPageFile="~/001_part/src/MasterPageLogin.master" Title="Entrar" %>
+<%@ Page Language="C#" MasterPageFile="~/MasterPageLogin.master" Title="Entrar" %>
 <script runat="server">
     protected void btnEntrar_Click(object sender, EventArgs e)
     {
         if (txtNumeroEmpregado.Text.Trim() == "") { lblMsg.Text = "Indique o número de empregado."; return; }
         Session["NumeroEmpregado"] = txtNumeroEmpregado.Text.Trim();
-        Response.Redirect("~/003_part/src/pontopessoal.aspx");
+        Response.Redirect("~/pontopessoal.aspx");
     }
 </script>
 <asp:Content ID="Content1" ContentPlaceHolderID="ContentPlaceHolder1" runat="server">

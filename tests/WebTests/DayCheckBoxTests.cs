@@ -6,7 +6,7 @@ public class DayCheckBoxTests
     public void TurnoDataGrelha_TickingAStartDayColoursThatBoxOnly_AndUntickingMakesItBlack()
     {
         Site site = new Site();
-        site.Get("002_part/src/TurnoDataGrelha.aspx");
+        site.Get("TurnoDataGrelha.aspx");
         site.Post("__EVENTTARGET", "ChkDiaIni11", "ChkDiaIni11", "on");
         Assert.Equal(new[] { "ChkDiaIni11" }, site.Red());
         site.Post("__EVENTTARGET", "ChkDiaIni11", "ChkDiaIni11", null);
@@ -18,7 +18,7 @@ public class DayCheckBoxTests
     public void TurnoDataGrelha_TickingEndDay1ColoursEndBox1Only_NotTheBoxesWhoseCaptionsAlsoHold1()
     {
         Site site = new Site();
-        site.Get("002_part/src/TurnoDataGrelha.aspx");
+        site.Get("TurnoDataGrelha.aspx");
         site.Post("__EVENTTARGET", "ChkDiaFim1", "ChkDiaFim1", "on");
         Assert.Equal(new[] { "ChkDiaFim1" }, site.Red());
     }
@@ -27,7 +27,7 @@ public class DayCheckBoxTests
     public void HorariosPessoalDataVigor_TickingADayColoursIt_AndUntickingMakesItBlack()
     {
         Site site = new Site();
-        site.Get("004_part/src/HorariosPessoalDataVigor.aspx");
+        site.Get("HorariosPessoalDataVigor.aspx");
         site.Post("__EVENTTARGET", "ChkDiaIni5", "ChkDiaIni5", "on");
         Assert.Equal(new[] { "ChkDiaIni5" }, site.Red());
         site.Post("__EVENTTARGET", "ChkDiaIni5", "ChkDiaIni5", null);

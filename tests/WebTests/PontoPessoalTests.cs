@@ -3,7 +3,7 @@ using Xunit;
 
 public class PontoPessoalTests
 {
-    const string Page = "003_part/src/pontopessoal.aspx";
+    const string Page = "pontopessoal.aspx";
     static readonly string MaxPontos3 = "-- AS MaxPontos From\nNumeroEmpregado;Data;MaxPontos\n7;2026-12-15;3";
 
     [Fact]
