@@ -133,21 +133,20 @@ public partial class pontopessoal : System.Web.UI.Page
         }
     }
 
-    private ImageButton _btnEmiminarDia5;
+    private ImageButton _btnEliminarDia5;
     /// <summary>
-    /// The name btnEmiminarDia5 is spelled this way on purpose. The handler btnEmiminarDia5_Click
-    /// and the markup control must use the same spelling, or the button stops binding.
+    /// This is the delete button for day 5. Its handler annuls the punch that the row shows.
     /// </summary>
-    protected virtual ImageButton btnEmiminarDia5
+    protected virtual ImageButton btnEliminarDia5
     {
-        get { return _btnEmiminarDia5; }
+        get { return _btnEliminarDia5; }
         set
         {
-            if (_btnEmiminarDia5 != null)
-                _btnEmiminarDia5.Click -= btnEmiminarDia5_Click;
-            _btnEmiminarDia5 = value;
-            if (_btnEmiminarDia5 != null)
-                _btnEmiminarDia5.Click += btnEmiminarDia5_Click;
+            if (_btnEliminarDia5 != null)
+                _btnEliminarDia5.Click -= btnEliminarDia5_Click;
+            _btnEliminarDia5 = value;
+            if (_btnEliminarDia5 != null)
+                _btnEliminarDia5.Click += btnEliminarDia5_Click;
         }
     }
 
@@ -244,17 +243,17 @@ public partial class pontopessoal : System.Web.UI.Page
         }
     }
 
-    private ImageButton _btnEmiminarDia6;
-    protected virtual ImageButton btnEmiminarDia6
+    private ImageButton _btnEliminarDia6;
+    protected virtual ImageButton btnEliminarDia6
     {
-        get { return _btnEmiminarDia6; }
+        get { return _btnEliminarDia6; }
         set
         {
-            if (_btnEmiminarDia6 != null)
-                _btnEmiminarDia6.Click -= btnEmiminarDia6_Click;
-            _btnEmiminarDia6 = value;
-            if (_btnEmiminarDia6 != null)
-                _btnEmiminarDia6.Click += btnEmiminarDia6_Click;
+            if (_btnEliminarDia6 != null)
+                _btnEliminarDia6.Click -= btnEliminarDia6_Click;
+            _btnEliminarDia6 = value;
+            if (_btnEliminarDia6 != null)
+                _btnEliminarDia6.Click += btnEliminarDia6_Click;
         }
     }
 
@@ -341,17 +340,17 @@ public partial class pontopessoal : System.Web.UI.Page
         }
     }
 
-    private ImageButton _btnEmiminarDia7;
-    protected virtual ImageButton btnEmiminarDia7
+    private ImageButton _btnEliminarDia7;
+    protected virtual ImageButton btnEliminarDia7
     {
-        get { return _btnEmiminarDia7; }
+        get { return _btnEliminarDia7; }
         set
         {
-            if (_btnEmiminarDia7 != null)
-                _btnEmiminarDia7.Click -= btnEmiminarDia7_Click;
-            _btnEmiminarDia7 = value;
-            if (_btnEmiminarDia7 != null)
-                _btnEmiminarDia7.Click += btnEmiminarDia7_Click;
+            if (_btnEliminarDia7 != null)
+                _btnEliminarDia7.Click -= btnEliminarDia7_Click;
+            _btnEliminarDia7 = value;
+            if (_btnEliminarDia7 != null)
+                _btnEliminarDia7.Click += btnEliminarDia7_Click;
         }
     }
 
@@ -438,17 +437,17 @@ public partial class pontopessoal : System.Web.UI.Page
         }
     }
 
-    private ImageButton _btnEmiminarDia8;
-    protected virtual ImageButton btnEmiminarDia8
+    private ImageButton _btnEliminarDia8;
+    protected virtual ImageButton btnEliminarDia8
     {
-        get { return _btnEmiminarDia8; }
+        get { return _btnEliminarDia8; }
         set
         {
-            if (_btnEmiminarDia8 != null)
-                _btnEmiminarDia8.Click -= btnEmiminarDia8_Click;
-            _btnEmiminarDia8 = value;
-            if (_btnEmiminarDia8 != null)
-                _btnEmiminarDia8.Click += btnEmiminarDia8_Click;
+            if (_btnEliminarDia8 != null)
+                _btnEliminarDia8.Click -= btnEliminarDia8_Click;
+            _btnEliminarDia8 = value;
+            if (_btnEliminarDia8 != null)
+                _btnEliminarDia8.Click += btnEliminarDia8_Click;
         }
     }
 
@@ -630,28 +629,28 @@ public partial class pontopessoal : System.Web.UI.Page
     protected void btnDiaMaisDia5_Click(object sender, ImageClickEventArgs e) { DiaMudar(txtDataProcDia5, 1); }
     protected void btnAlterarRegistoDia5_Click(object sender, ImageClickEventArgs e) { AlterarRegisto(txtDataDia5, txtHoraDia5, lblDataHoraDiaOriginal5); }
     protected void btnGravarDia5_Click(object sender, ImageClickEventArgs e) { Gravar(txtDataProcDia5, txtDataDia5, txtHoraDia5, lblDataHoraDiaOriginal5); }
-    protected void btnEmiminarDia5_Click(object sender, ImageClickEventArgs e) { Eliminar(txtDataProcDia5, txtDataDia5, txtHoraDia5, lblDataHoraDiaOriginal5); }
+    protected void btnEliminarDia5_Click(object sender, ImageClickEventArgs e) { Eliminar(txtDataProcDia5, txtDataDia5, txtHoraDia5, lblDataHoraDiaOriginal5); }
     protected void btnAnularAlteracaoDia5_Click(object sender, ImageClickEventArgs e) { AnularAlteracao(txtDataDia5, txtHoraDia5, lblDataHoraDiaOriginal5); }
 
     protected void btnDiaMenosDia6_Click(object sender, ImageClickEventArgs e) { DiaMudar(txtDataProcDia6, -1); }
     protected void btnDiaMaisDia6_Click(object sender, ImageClickEventArgs e) { DiaMudar(txtDataProcDia6, 1); }
     protected void btnAlterarRegistoDia6_Click(object sender, ImageClickEventArgs e) { AlterarRegisto(txtDataDia6, txtHoraDia6, lblDataHoraDiaOriginal6); }
     protected void btnGravarDia6_Click(object sender, ImageClickEventArgs e) { Gravar(txtDataProcDia6, txtDataDia6, txtHoraDia6, lblDataHoraDiaOriginal6); }
-    protected void btnEmiminarDia6_Click(object sender, ImageClickEventArgs e) { Eliminar(txtDataProcDia6, txtDataDia6, txtHoraDia6, lblDataHoraDiaOriginal6); }
+    protected void btnEliminarDia6_Click(object sender, ImageClickEventArgs e) { Eliminar(txtDataProcDia6, txtDataDia6, txtHoraDia6, lblDataHoraDiaOriginal6); }
     protected void btnAnularAlteracaoDia6_Click(object sender, ImageClickEventArgs e) { AnularAlteracao(txtDataDia6, txtHoraDia6, lblDataHoraDiaOriginal6); }
 
     protected void btnDiaMenosDia7_Click(object sender, ImageClickEventArgs e) { DiaMudar(txtDataProcDia7, -1); }
     protected void btnDiaMaisDia7_Click(object sender, ImageClickEventArgs e) { DiaMudar(txtDataProcDia7, 1); }
     protected void btnAlterarRegistoDia7_Click(object sender, ImageClickEventArgs e) { AlterarRegisto(txtDataDia7, txtHoraDia7, lblDataHoraDiaOriginal7); }
     protected void btnGravarDia7_Click(object sender, ImageClickEventArgs e) { Gravar(txtDataProcDia7, txtDataDia7, txtHoraDia7, lblDataHoraDiaOriginal7); }
-    protected void btnEmiminarDia7_Click(object sender, ImageClickEventArgs e) { Eliminar(txtDataProcDia7, txtDataDia7, txtHoraDia7, lblDataHoraDiaOriginal7); }
+    protected void btnEliminarDia7_Click(object sender, ImageClickEventArgs e) { Eliminar(txtDataProcDia7, txtDataDia7, txtHoraDia7, lblDataHoraDiaOriginal7); }
     protected void btnAnularAlteracaoDia7_Click(object sender, ImageClickEventArgs e) { AnularAlteracao(txtDataDia7, txtHoraDia7, lblDataHoraDiaOriginal7); }
 
     protected void btnDiaMenosDia8_Click(object sender, ImageClickEventArgs e) { DiaMudar(txtDataProcDia8, -1); }
     protected void btnDiaMaisDia8_Click(object sender, ImageClickEventArgs e) { DiaMudar(txtDataProcDia8, 1); }
     protected void btnAlterarRegistoDia8_Click(object sender, ImageClickEventArgs e) { AlterarRegisto(txtDataDia8, txtHoraDia8, lblDataHoraDiaOriginal8); }
     protected void btnGravarDia8_Click(object sender, ImageClickEventArgs e) { Gravar(txtDataProcDia8, txtDataDia8, txtHoraDia8, lblDataHoraDiaOriginal8); }
-    protected void btnEmiminarDia8_Click(object sender, ImageClickEventArgs e) { Eliminar(txtDataProcDia8, txtDataDia8, txtHoraDia8, lblDataHoraDiaOriginal8); }
+    protected void btnEliminarDia8_Click(object sender, ImageClickEventArgs e) { Eliminar(txtDataProcDia8, txtDataDia8, txtHoraDia8, lblDataHoraDiaOriginal8); }
     protected void btnAnularAlteracaoDia8_Click(object sender, ImageClickEventArgs e) { AnularAlteracao(txtDataDia8, txtHoraDia8, lblDataHoraDiaOriginal8); }
 
     protected void btnDiaMenosDia9_Click(object sender, ImageClickEventArgs e) { DiaMudar(txtDataProcDia9, -1); }

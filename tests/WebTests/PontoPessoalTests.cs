@@ -149,7 +149,7 @@ public class PunchRowTests
     {
         Site site = SignedIn();
         int mark = Site.LogMark();
-        site.Click("btnEmiminarDia8", "txtDataDia8", "2026-12-14", "txtHoraDia8", "12:00");
+        site.Click("btnEliminarDia8", "txtDataDia8", "2026-12-14", "txtHoraDia8", "12:00");
         Assert.Contains("Update Ponto Set Ponto.Anulado=-1 Where Ponto.NumeroEmpregado=? And Ponto.DataHoraHorario=? | @p1=7 | @p2=2026-12-14 12:00:00", Site.Log(mark));
         Assert.Equal("", site.Text("txtHoraDia8"));
     }
