@@ -139,7 +139,7 @@ public partial class pontopessoal : System.Web.UI.Page, System.Web.SessionState.
 			LordaVex.FuncoesWeb.EliminarFaltasExtrasNaoConfirmadasEmpregadosDemitidos();
 
 			// ler a importação do ponto na altura que carrega a página, caso a importação seja feita por uma tarefa automática, ou através de WS
-			LordaVex.ImportarDadosExtermos.ImportarDadosExternos2(true, intEsta_Opcao);
+			LordaVex.ImportarDadosExternos.ImportarDadosExternos2(true, intEsta_Opcao);
 
 			// SQLServer: ignorar verificação de extras nas férias
 			if (Strings.InStr(LordaVex.FuncoesWeb.LerWebConfig("ConnStr"), "sqloledb") != 0 && !LordaVex.FuncoesWeb.TemCampo("SisConfiguracaoGeral", "ExtraFerias"))

@@ -5,7 +5,7 @@ using LordaVex.DAL.OLEDB;
 
 namespace LordaVex
 {
-    public static class ImportarDadosExtermos
+    public static class ImportarDadosExternos
     {
         /// <summary>
         /// Imports the punches that an automatic task or a web service left in the folder of the

@@ -85,7 +85,7 @@ public class LordaVexTests
         string file = Path.Combine(folder, "picagens.txt");
         File.WriteAllLines(file, new[] { "7;2026-12-14 08:01;3", "sete;ontem;3" });
         int mark = Log().Length;
-        ImportarDadosExtermos.ImportarDadosExternos2(true, 21);
+        ImportarDadosExternos.ImportarDadosExternos2(true, 21);
         string log = Log().Substring(mark);
         Assert.Contains("Insert Into Ponto (NumeroEmpregado, Data, DataHora, DataHoraHorario, Relogio, Anulado, OrdemEntradaDia) Select ?, ?, ?, ?, ?, 0, Count(*)+1 From Ponto Where Ponto.NumeroEmpregado=? And Ponto.Data=? | @p1=7 | @p2=2026-12-14 00:00:00 | @p3=2026-12-14 08:01:00 | @p4=2026-12-14 08:01:00 | @p5=3", log);
         Assert.Matches(@"Insert Into ErrosImportacaoExportacao \(Opcao, Data, Ficheiro, Linha, Descricao\) Values \(\?, \?, \?, \?, \?\) \| @p1=21 \| @p2=[0-9: -]+ \| @p3=picagens.txt \| @p4=2 \| @p5=sete;ontem;3", log);
