@@ -9,7 +9,7 @@ using LordaVex.DAL.OLEDB;
 
 public partial class pontopessoal : System.Web.UI.Page, System.Web.SessionState.IRequiresSessionState
 {
-	void CarregaGrelha(long lngNumeroEmpregado, DateTime dtDatahora, DateTime dtDataFim, bool dblPesquisar, bool intFiltroPorOmissao)
+	void CarregaGrelha(long lngNumeroEmpregado, DateTime dtDatahora, DateTime dtDataFim, bool blnPesquisar, bool blnFiltroPorOmissao)
 	{
 		bool blnOcultarExtrasFaltasWeb;
 		bool blnACL;
@@ -25,7 +25,7 @@ public partial class pontopessoal : System.Web.UI.Page, System.Web.SessionState.
 		string strFiltroVazio;
 		string strAcrescentarfiltroFaltas;
 		string[,] strFiltro = new string[7, 3];
-		long intC;
+		int intC;
 		long numRows;
 		int intFiltro = 0;
 		int i = 0;
@@ -113,7 +113,7 @@ public partial class pontopessoal : System.Web.UI.Page, System.Web.SessionState.
 
 				for (intC = 0; intC <= dtbMaxPontos.Rows.Count - 1; intC++)
 				{
-					strcpos = "Update Ponto Set Ponto.IdObjecto=" + dtbMaxPontos.Rows[(int)intC]["IdObjecto"] + " Where Ponto.Relogio=" + dtbMaxPontos.Rows[(int)intC]["Numero"] + " And Ponto.IdObjecto Is Null";
+					strcpos = "Update Ponto Set Ponto.IdObjecto=" + dtbMaxPontos.Rows[intC]["IdObjecto"] + " Where Ponto.Relogio=" + dtbMaxPontos.Rows[intC]["Numero"] + " And Ponto.IdObjecto Is Null";
 					numRows = LordaVex.DAL.OLEDB.LigacaoFastOLEDB.FastExecNonQuery(strcpos);
 				}
 				dtbMaxPontos.Clear();
@@ -155,14 +155,14 @@ public partial class pontopessoal : System.Web.UI.Page, System.Web.SessionState.
 				numRows = LordaVex.DAL.OLEDB.LigacaoFastOLEDB.FastExecNonQuery(strcpos);
 			}
 
-			if (intFiltroPorOmissao)
+			if (blnFiltroPorOmissao)
 				lngNumeroEmpregado = 0;
 
 			if (ChkVisualizarExtraFaltas.Checked)
 				intOcultarExtrasFaltasWeb = 0;
 			else
 				intOcultarExtrasFaltasWeb = 1;
-			blnOcultarExtrasFaltasWeb = intOcultarExtrasFaltasWeb == 0 ? false : true;
+			blnOcultarExtrasFaltasWeb = intOcultarExtrasFaltasWeb != 0;
 
 			lblOcultarExtrasFaltasWeb.Text = blnOcultarExtrasFaltasWeb.ToString();
 
@@ -264,7 +264,7 @@ public partial class pontopessoal : System.Web.UI.Page, System.Web.SessionState.
 					}
 
 					// primeira vez usa o dia inicial do fecho de ponto
-					if (intFiltroPorOmissao & strFiltroLido != "")
+					if (blnFiltroPorOmissao & strFiltroLido != "")
 					{
 						if (strFiltroLido.Split(';')[2] != "")
 							dtaDataInicio1 = Conversions.ToDate(strFiltroLido.Split(';')[2]);
@@ -1090,7 +1090,7 @@ public partial class pontopessoal : System.Web.UI.Page, System.Web.SessionState.
 
 				for (intC = 0; intC <= dtbMaxPontos.Rows.Count - 1; intC++)
 				{
-					strCodigosFaltaCompensacao = strCodigosFaltaCompensacao + (strCodigosFaltaCompensacao == "" ? "(" : ",") + dtbMaxPontos.Rows[(int)intC][0];
+					strCodigosFaltaCompensacao = strCodigosFaltaCompensacao + (strCodigosFaltaCompensacao == "" ? "(" : ",") + dtbMaxPontos.Rows[intC][0];
 				}
 
 				if (strCodigosFaltaCompensacao != "")
