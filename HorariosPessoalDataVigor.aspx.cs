@@ -23,133 +23,131 @@ public partial class HorariosPessoalDataVigor : System.Web.UI.Page, System.Web.S
         // checkbox in the chain wins.
         if (Strings.InStr(ChkDiaIni1.Text, strDia, CompareMethod.Binary) != 0)
         {
-            // IIf is an ordinary function call, so both colours are evaluated before one is
-            // chosen. It returns object, which is why the result is cast back to Color. The same
-            // pattern repeats in every branch below, so a change to the colour rule must be made
-            // in all 31 places.
-            ChkDiaIni1.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            // The same pattern repeats in every branch below, so a change to the colour rule must
+            // be made in all 31 places.
+            ChkDiaIni1.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni2.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni2.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni2.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni3.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni3.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni3.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni4.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni4.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni4.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni5.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni5.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni5.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni6.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni6.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni6.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni7.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni7.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni7.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni8.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni8.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni8.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni9.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni9.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni9.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni10.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni10.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni10.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni11.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni11.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni11.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni12.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni12.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni12.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni13.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni13.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni13.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni14.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni14.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni14.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni15.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni15.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni15.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni16.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni16.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni16.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni17.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni17.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni17.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni18.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni18.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni18.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni19.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni19.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni19.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni20.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni20.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni20.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni21.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni21.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni21.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni22.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni22.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni22.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni23.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni23.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni23.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni24.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni24.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni24.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni25.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni25.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni25.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni26.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni26.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni26.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni27.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni27.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni27.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni28.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni28.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni28.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni29.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni29.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni29.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni30.Text, strDia, CompareMethod.Binary) != 0)
         {
-            ChkDiaIni30.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni30.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
         else if (Strings.InStr(ChkDiaIni31.Text, strDia, CompareMethod.Binary) != 0)
         {
             // If no caption contains strDia, the chain ends without a change and every checkbox
             // keeps its current ForeColor.
-            ChkDiaIni31.ForeColor = (System.Drawing.Color)Interaction.IIf(lngCor == 255L, System.Drawing.Color.Red, System.Drawing.Color.Black);
+            ChkDiaIni31.ForeColor = lngCor == 255L ? System.Drawing.Color.Red : System.Drawing.Color.Black;
         }
     }
 
